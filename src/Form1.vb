@@ -8,6 +8,7 @@ Public Class Form1
     Const sOptions As String = "Opções"
     Const sSounds As String = "Sounds"
     Public Const sInfo As String = "Info"
+    Private player As mci
 
     Private Sub btnSair_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSair.Click
         End
@@ -100,7 +101,7 @@ Public Class Form1
             lv1.Items(0).Checked = True
 
             If ReadIni(iniFile, sSounds, "Playsound", String.Empty) = "1" Then
-                Dim player As New mci
+                player = New mci
                 player.filename = Application.StartupPath & "\Audio\" & ReadIni(iniFile, sSounds, "SoundFile", String.Empty)
                 player.Open()
                 ' The Volume value must be between 0 and 255, or CByte throws into the Catch
