@@ -71,14 +71,14 @@ Public Class InstaladorTests
         Return Sh("timeout 20 xdotool search --sync --onlyvisible --name '" & nome & "' | head -1")
     End Function
 
-    Private Sub Teclas(ByVal nome As String, ByVal teclas As String)
+    Private Sub Teclas(ByVal teclas As String, Optional ByVal nome As String = "^" & Titulo & "$")
         Sh("xdotool windowfocus --sync " & Janela(nome) & " key " & teclas & "; sleep 1")
     End Sub
 
     ' Copies the text of the message box on screen, answers it with Return, and returns the text.
     Private Function Mensagem() As String
         Janela("^OK$")
-        Return Sh("xdotool getactivewindow key ctrl+c; sleep 1; xclip -selection clipboard -o; xdotool key Return")
+        Return Sh("xclip -selection clipboard < /dev/null; xdotool getactivewindow key ctrl+c; sleep 1; xclip -selection clipboard -o; xdotool key Return")
     End Function
 
     Private Function Configuracoes(ByVal versao As String, ByVal pasta As String) As String
@@ -91,7 +91,7 @@ Public Class InstaladorTests
         Configurar("FrameTitle=Versoes")
         Iniciar()
         Assert.NotEqual("", Janela("^Versoes$"))
-        Teclas("^" & Titulo & "$", "alt+i")
+        Teclas("alt+i")
         Assert.Contains("A instalação foi concluída com êxito!", Mensagem())
         Assert.True(Terminou())
         Assert.True(File.Exists(Path.Combine(Configuracoes("2020.0", "enu"), "Script.jss")))
@@ -107,7 +107,7 @@ Public Class InstaladorTests
         Jaws("2017.0 2019.0 2020.0")
         Iniciar()
         ' Down twice stops on the last item, 2019.0, unless 2017.0 is listed below it.
-        Teclas("^" & Titulo & "$", "Down Down space alt+i")
+        Teclas("Down Down space alt+i")
         Assert.Contains("êxito", Mensagem())
         Assert.True(File.Exists(Path.Combine(Configuracoes("2020.0", "enu"), "Script.jss")))
         Assert.True(File.Exists(Path.Combine(Configuracoes("2019.0", "enu"), "Script.jss")))
@@ -116,7 +116,6 @@ Public Class InstaladorTests
 
     <Fact>
     Public Sub SemOArgumentoDoInstaladorNaoAbre()
-        Jaws("2020.0")
         Iniciar("")
         Assert.True(Terminou())
         Iniciar("outro")
@@ -175,10 +174,10 @@ Public Class InstaladorTests
     Public Sub SairEEscapeTerminam()
         Jaws("2020.0")
         Iniciar()
-        Teclas("^" & Titulo & "$", "alt+s")
+        Teclas("alt+s")
         Assert.True(Terminou())
         Iniciar()
-        Teclas("^" & Titulo & "$", "Escape")
+        Teclas("Escape")
         Assert.True(Terminou())
     End Sub
 
@@ -214,13 +213,13 @@ Public Class InstaladorTests
         Jaws("2020.0")
         Configurar("ShowInfo=1", "InfoTitle=Ajuda", "InfoFile=nada.txt")
         Iniciar()
-        Teclas("^" & Titulo & "$", "alt+f")
+        Teclas("alt+f")
         Assert.Contains("Arquivo de informações não encontrado!", Mensagem())
         Configurar("InfoFile=info.txt")
-        Teclas("^" & Titulo & "$", "alt+f")
+        Teclas("alt+f")
         Dim texto As String = Sh("xdotool windowfocus --sync " & Janela("^Ajuda$") & " key ctrl+c; sleep 1; xclip -selection clipboard -o")
         Assert.Equal(File.ReadAllText(Path.Combine(app, "Info", "info.txt")).Trim(), texto)
-        Teclas("^Ajuda$", "Escape")
+        Teclas("Escape", "^Ajuda$")
         Assert.Equal("", Sh("xdotool search --onlyvisible --name '^Ajuda$'"))
         Assert.False(programa.HasExited)
     End Sub
@@ -229,10 +228,11 @@ Public Class InstaladorTests
     Public Sub InstalarSoComVersaoMarcada()
         Jaws("2020.0")
         Iniciar()
-        Teclas("^" & Titulo & "$", "space alt+i")
+        Teclas("space alt+i")
+        Assert.Equal("", Sh("xdotool search --onlyvisible --name '^OK$'"))
         Assert.False(programa.HasExited)
         Assert.Empty(Directory.GetFileSystemEntries(Configuracoes("2020.0", "enu")))
-        Teclas("^" & Titulo & "$", "space alt+i")
+        Teclas("space alt+i")
         Assert.Contains("êxito", Mensagem())
         Assert.True(File.Exists(Path.Combine(Configuracoes("2020.0", "enu"), "Script.jss")))
     End Sub
@@ -242,7 +242,7 @@ Public Class InstaladorTests
         Jaws("2020.0")
         Configurar("ModifyScriptName=1", "Application=novo|notepad", "ScriptName=S")
         Iniciar()
-        Teclas("^" & Titulo & "$", "alt+i")
+        Teclas("alt+i")
         Assert.Contains("êxito", Mensagem())
         Dim compartilhadas As String = "/usr/share/Freedom Scientific/jaws/2020.0/settings/"
         Assert.Equal(New String() {"[ConfigNames]", "notepad=S", "wordpad=wordpad", "novo=S"}, File.ReadAllLines(compartilhadas & "enu/ConfigNames.ini"))
@@ -254,7 +254,7 @@ Public Class InstaladorTests
         Jaws("2020.0")
         Configurar("Extras=1")
         Iniciar()
-        Teclas("^" & Titulo & "$", "alt+i")
+        Teclas("alt+i")
         Assert.Contains("êxito", Mensagem())
         Assert.Equal(File.ReadAllBytes(Path.Combine(app, "Extras", "AlsaroJawsTools.dll")), File.ReadAllBytes("/AlsaroJawsTools.dll"))
         Assert.Contains("/nologo /tlb /codebase /silent", Sh("sleep 3; cat '" & app & "/RegAsm.log'"))
@@ -262,7 +262,7 @@ Public Class InstaladorTests
         File.Delete(Path.Combine(app, "RegAsm.log"))
         File.WriteAllText("/AlsaroJawsTools.dll", "antigo")
         Iniciar()
-        Teclas("^" & Titulo & "$", "alt+i")
+        Teclas("alt+i")
         Assert.Contains("êxito", Mensagem())
         Assert.Equal("antigo", Sh("sleep 3; cat /AlsaroJawsTools.dll '" & app & "/RegAsm.log'"))
     End Sub
@@ -272,7 +272,7 @@ Public Class InstaladorTests
         Jaws("2020.0")
         Directory.Delete(config, True)
         Iniciar()
-        Teclas("^" & Titulo & "$", "alt+i")
+        Teclas("alt+i")
         Assert.Contains("DirectoryNotFoundException", Mensagem())
         Assert.True(Terminou())
     End Sub
