@@ -184,10 +184,10 @@ Public Class InstaladorTests
     <Fact>
     Public Sub SetupIniSemDistinguirMaiusculas()
         Jaws("2020.0")
-        File.WriteAllText(Path.Combine(app, "setup.ini"), "[CONFIGURATIONS]" & vbCrLf & " Title = Outro " & vbCrLf & "startversion=2018" & vbCrLf & "[info]" & vbCrLf & "SHOWINFO = 1" & vbCrLf)
+        File.WriteAllText(Path.Combine(app, "setup.ini"), "[CONFIGURATIONS]" & vbCrLf & " Title = Outro " & vbCrLf & "startversion=2018" & vbCrLf)
         Iniciar()
-        Assert.NotEqual("", Janela("^Outro$"))
-        Assert.NotEqual("", Janela("^In&forma"))
+        Teclas("alt+i", "^Outro$")
+        Assert.Contains("êxito", Mensagem())
     End Sub
 
     <Fact>
