@@ -1,5 +1,3 @@
-Imports System.IO
-
 Public Class Info
 
     Private Sub Info_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load

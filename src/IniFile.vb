@@ -1,5 +1,3 @@
-Imports System.IO
-
 ''' <summary>
 ''' Reads and writes INI files as Windows' profile-string functions do, in managed code.
 ''' </summary>
