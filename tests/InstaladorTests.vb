@@ -150,7 +150,7 @@ Public Class InstaladorTests
 
     ' Returns the left edge of the button whose name matches the pattern.
     Private Function Esquerda(ByVal botao As String) As Integer
-        Return CInt(Sh("xwininfo -id $(timeout 20 xdotool search --sync --onlyvisible --name '" & botao & "') | sed -n 's/.*Relative upper-left X: *//p'"))
+        Return CInt(Sh("xwininfo -id " & Janela(botao) & " | sed -n 's/.*Relative upper-left X: *//p'"))
     End Function
 
     <Fact>
