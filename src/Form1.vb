@@ -79,9 +79,9 @@ Public Class Form1
             Dim dInfo() As DirectoryInfo
             dInfo = d.GetDirectories
             For Each D1 As DirectoryInfo In dInfo
-                ' A folder name such as "2020.0" becomes 2020 and is listed only if it is at least
-                ' StartVersion and contains ".0".
-                If CInt(D1.Name.Replace(".0", String.Empty)) >= startVersion And D1.Name.Contains(".0") Then
+                ' A folder name such as "2020.0" becomes 2020 and is listed only if it is numeric, at
+                ' least StartVersion and contains ".0"; other folders are skipped.
+                If IsNumeric(D1.Name.Replace(".0", String.Empty)) AndAlso CInt(D1.Name.Replace(".0", String.Empty)) >= startVersion And D1.Name.Contains(".0") Then
                     Dim i As New ListViewItem
 
                     i.Text = "Jaws " & D1.Name
@@ -145,6 +145,8 @@ Public Class Form1
                     ver = item.Text.Split(" "c)(1)
 
                     Dim c As New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\Freedom Scientific\jaws\" & ver & "\settings")
+                    ' A version that was never run has no settings folder, so it is skipped.
+                    If Not c.Exists Then Continue For
                     For Each d As DirectoryInfo In c.GetDirectories
                         If d.Exists Then
                             ' Only the enu, ptb and ptg language folders receive the scripts,

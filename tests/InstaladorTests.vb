@@ -88,6 +88,7 @@ Public Class InstaladorTests
     <Fact>
     Public Sub IniciaListaEInstalaNaPrimeiraVersao()
         Jaws("2017.0 2019.0 2020.0 2021.1")
+        Sh("mkdir '/Freedom Scientific/Jaws/Scripts'")
         Configurar("FrameTitle=Versoes")
         Iniciar()
         Assert.NotEqual("", Janela("^Versoes$"))
@@ -105,9 +106,11 @@ Public Class InstaladorTests
     <Fact>
     Public Sub InstalaEmCadaVersaoMarcada()
         Jaws("2017.0 2019.0 2020.0")
+        ' 2018.0 was never run, so it has no settings folder.
+        Sh("mkdir '/Freedom Scientific/Jaws/2018.0'")
         Iniciar()
-        ' Down twice stops on the last item, 2019.0, unless 2017.0 is listed below it.
-        Teclas("Down Down space alt+i")
+        ' Down twice from 2019.0 stops on the last item, 2018.0, unless 2017.0 is listed below it.
+        Teclas("Down space Down Down space alt+i")
         Assert.Contains("êxito", Mensagem())
         Assert.True(File.Exists(Path.Combine(Configuracoes("2020.0", "enu"), "Script.jss")))
         Assert.True(File.Exists(Path.Combine(Configuracoes("2019.0", "enu"), "Script.jss")))
@@ -270,7 +273,7 @@ Public Class InstaladorTests
     <Fact>
     Public Sub FalhaNaInstalacaoMostraOErroETermina()
         Jaws("2020.0")
-        Directory.Delete(config, True)
+        Directory.Delete(Path.Combine(app, "PastaScripts"), True)
         Iniciar()
         Teclas("alt+i")
         Assert.Contains("DirectoryNotFoundException", Mensagem())
