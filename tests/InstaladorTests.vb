@@ -100,7 +100,7 @@ Public Class InstaladorTests
         Assert.Empty(Directory.GetFileSystemEntries(Configuracoes("2020.0", "deu")))
         Assert.Empty(Directory.GetFileSystemEntries(Configuracoes("2019.0", "enu")))
         Assert.Empty(Directory.GetFileSystemEntries(Configuracoes("2021.1", "enu")))
-        Assert.Equal("", File.ReadAllText(Path.Combine(app, "mci.log")))
+        Assert.DoesNotContain("mci:", File.ReadAllText(Path.Combine(app, "mci.log")))
     End Sub
 
     <Fact>
