@@ -53,10 +53,10 @@ Public Class Form1
 
         Dim startVersion As Integer = CInt(ReadIni(iniFile, sConfig, "StartVersion", String.Empty))
 
-        Dim info_value As String = ReadIni(iniFile, sInfo, "ShowInfo", String.Empty)
+        Dim showInfo As String = ReadIni(iniFile, sInfo, "ShowInfo", String.Empty)
         ' Any ShowInfo value other than "1" hides the info button and moves the two remaining
         ' buttons to fill the row.
-        If info_value <> "1" Then
+        If showInfo <> "1" Then
             Me.btnInfo.Enabled = False
             Me.btnInfo.Visible = False
             Me.btnInstalar.Left = 83
@@ -68,10 +68,10 @@ Public Class Form1
         End If
 
         Try
-            Dim varr As String = Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles)
+            Dim programFiles As String = Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles)
             ' A 32-bit process on 64-bit Windows gets the "Program Files (x86)" path here, so
             ' removing " (x86)" points at the native Program Files folder.
-            Dim d As New DirectoryInfo(varr.Replace(" (x86)", String.Empty) & "\Freedom Scientific\Jaws")
+            Dim d As New DirectoryInfo(programFiles.Replace(" (x86)", String.Empty) & "\Freedom Scientific\Jaws")
             If Not d.Exists Then
                 MessageBox.Show("Não foram encontradas versões do Jaws instaladas!", titulo, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End
@@ -144,10 +144,10 @@ Public Class Form1
                     ' version is the part after the first space.
                     ver = item.Text.Split(" "c)(1)
 
-                    Dim c As New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\Freedom Scientific\jaws\" & ver & "\settings")
+                    Dim settings As New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\Freedom Scientific\jaws\" & ver & "\settings")
                     ' A version that was never run has no settings folder, so it is skipped.
-                    If Not c.Exists Then Continue For
-                    For Each d As DirectoryInfo In c.GetDirectories
+                    If Not settings.Exists Then Continue For
+                    For Each d As DirectoryInfo In settings.GetDirectories
                         If d.Exists Then
                             ' Only the enu, ptb and ptg language folders receive the scripts,
                             ' matched without regard to case; other languages are skipped.
@@ -155,12 +155,12 @@ Public Class Form1
                                 DirectoryCopy(Application.StartupPath & "\PastaScripts", d.FullName, True)
 
                                 'modificando nome de script
-                                Dim configName As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Freedom Scientific\jaws\" & ver & "\settings\" & d.Name
+                                Dim sharedSettings As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Freedom Scientific\jaws\" & ver & "\settings\" & d.Name
                                 ' Each application in the pipe-separated list is mapped to the
                                 ' script name, and only in an existing ConfigNames.ini, which is
                                 ' never created here.
                                 If modificaScript = "1" Then
-                                    Dim configNames As String = configName & "\ConfigNames.ini"
+                                    Dim configNames As String = sharedSettings & "\ConfigNames.ini"
                                     If File.Exists(configNames) Then
                                         Dim s As String
                                         For Each s In app.Split("|"c)
@@ -172,28 +172,28 @@ Public Class Form1
                                 'gerenciando arquivos extras
                                 If extras = "1" Then
 
-                                    Dim filex As String = Environment.GetFolderPath(Environment.SpecialFolder.System) & "\AlsaroJawsTools.dll"
+                                    Dim systemDll As String = Environment.GetFolderPath(Environment.SpecialFolder.System) & "\AlsaroJawsTools.dll"
 
-                                    Dim filed As String = Application.StartupPath & "\Extras\AlsaroJawsTools.dll"
+                                    Dim extrasDll As String = Application.StartupPath & "\Extras\AlsaroJawsTools.dll"
                                     ' An existing copy of the helper in the system folder is never
                                     ' overwritten.
-                                    If Not File.Exists(filex) And File.Exists(filed) Then
-                                        File.Copy(filed, filex, True)
+                                    If Not File.Exists(systemDll) And File.Exists(extrasDll) Then
+                                        File.Copy(extrasDll, systemDll, True)
                                         ' da um tempo
                                         System.Threading.Thread.Sleep(1000)
                                     End If
 
-                                    Dim t As String
-                                    t = Environment.GetEnvironmentVariable("WINDIR")
+                                    Dim regAsm As String
+                                    regAsm = Environment.GetEnvironmentVariable("WINDIR")
                                     ' An 8-byte pointer means a 64-bit process, so the Framework64
                                     ' RegAsm is chosen to match its bitness.
                                     If Runtime.InteropServices.Marshal.SizeOf(GetType(IntPtr)) = 8 Then
                                         '64 bits
-                                        t = t & "\Microsoft.NET\Framework64\v2.0.50727\RegAsm.exe"
+                                        regAsm = regAsm & "\Microsoft.NET\Framework64\v2.0.50727\RegAsm.exe"
 
                                     Else
                                         '32 bit
-                                        t = t & "\Microsoft.NET\Framework\v2.0.50727\RegAsm.exe"
+                                        regAsm = regAsm & "\Microsoft.NET\Framework\v2.0.50727\RegAsm.exe"
 
                                     End If
                                     'gerencia registro
@@ -210,8 +210,8 @@ Public Class Form1
                                         alsaro = Nothing
                                     Catch ex As Exception
                                         'falhou -> procede registro
-                                        If File.Exists(t) And File.Exists(filex) Then
-                                            Dim arg As String = t & " " & filex & " /nologo /tlb /codebase /silent"
+                                        If File.Exists(regAsm) And File.Exists(systemDll) Then
+                                            Dim arg As String = regAsm & " " & systemDll & " /nologo /tlb /codebase /silent"
 
                                             Dim proc As New Process
                                             proc.StartInfo.FileName = "cmd.exe "
@@ -283,12 +283,12 @@ Public Class Form1
     End Sub
 
     Private Sub btnInfo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnInfo.Click
-        Dim infoTitle, infoMessage As String
+        Dim infoTitle, infoFile As String
         infoTitle = ReadIni(iniFile, sInfo, "InfoTitle", String.Empty)
         My.Forms.Info.Text = infoTitle
-        infoMessage = ReadIni(iniFile, sInfo, "InfoFile", String.Empty)
-        infoMessage = Application.StartupPath & "\Info\" & infoMessage
-        If Not File.Exists(infoMessage) Then
+        infoFile = ReadIni(iniFile, sInfo, "InfoFile", String.Empty)
+        infoFile = Application.StartupPath & "\Info\" & infoFile
+        If Not File.Exists(infoFile) Then
             MessageBox.Show("Arquivo de informações não encontrado!", titulo, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Else
             btnInstalar.Focus()
