@@ -76,16 +76,11 @@ Public Class Form1
                 MessageBox.Show("Não foram encontradas versões do Jaws instaladas!", titulo, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End
             End If
-            Dim dInfo() As DirectoryInfo
-            dInfo = d.GetDirectories
-            For Each D1 As DirectoryInfo In dInfo
+            For Each D1 As DirectoryInfo In d.GetDirectories
                 ' A folder name such as "2020.0" becomes 2020 and is listed only if it is numeric, at
                 ' least StartVersion and contains ".0"; other folders are skipped.
                 If IsNumeric(D1.Name.Replace(".0", String.Empty)) AndAlso CInt(D1.Name.Replace(".0", String.Empty)) >= startVersion And D1.Name.Contains(".0") Then
-                    Dim i As New ListViewItem
-
-                    i.Text = "Jaws " & D1.Name
-                    lv1.Items.Add(i)
+                    lv1.Items.Add("Jaws " & D1.Name)
                 End If
             Next
 
@@ -106,7 +101,7 @@ Public Class Form1
                 player.Open()
                 ' The Volume value must be between 0 and 255, or CByte throws into the Catch
                 ' below, which ends the program.
-                player.Volume = CByte(CInt(ReadIni(iniFile, sSounds, "Volume", "0")))
+                player.Volume = CByte(ReadIni(iniFile, sSounds, "Volume", "0"))
                 player.Playmode = 1
                 player.Play()
             End If
@@ -199,14 +194,12 @@ Public Class Form1
                                     'gerencia registro
                                     Dim alsaro As Object
 
-                                    Dim tex As String
-
                                     ' If creating the object or calling it fails for any reason,
                                     ' the helper is treated as unregistered and registration runs.
                                     Try
                                         'tenta instanciar a dll
                                         alsaro = CreateObject("AlsaroJawsTools.Scripting")
-                                        tex = alsaro.getwindowtext(0)
+                                        alsaro.getwindowtext(0)
                                         alsaro = Nothing
                                     Catch ex As Exception
                                         'falhou -> procede registro
@@ -301,7 +294,6 @@ Public Class Form1
     ''' raises this event too.
     ''' </summary>
     Private Sub lv1_ItemChecked(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckedEventArgs) Handles lv1.ItemChecked
-        Dim lv1 As ListView = CType(sender, ListView)
         btnInstalar.Enabled = False
         For Each item As ListViewItem In lv1.Items
             If item.Checked = True Then

@@ -16,7 +16,7 @@ Public Class mci
     ' 0-255, turned into MCI's 0-1000.
     Public WriteOnly Property Volume() As Byte
         Set(ByVal value As Byte)
-            Send("setaudio " & sAlias & " volume to " & (CInt(value) * 1000 \ 255))
+            Send("setaudio " & sAlias & " volume to " & (value * 1000 \ 255))
         End Set
     End Property
 
